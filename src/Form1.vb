@@ -1,0 +1,543 @@
+Imports System.IO.Ports
+
+''' <summary>
+''' Finds the meter by opening each listed serial port in turn and sending "&amp;CY#". Timer1 (1 s)
+''' drives the handshake and timeouts, and Timer2 (10 ms) polls for replies.
+''' </summary>
+Public Class Form1
+    Private ComX As Integer    '已选串口的索引
+    Private ComCT As Integer    '串口通信计数，多次发&CY都没有回应认为电脑与表之间通信出错.
+    Private strTxd As String    '串口发送缓冲区
+    Private ComStage As Byte    '串口通信状态 0-无会话(未通信),1-会话中(已发&CY握手但未回应),2-已建立会话(通信正常);
+
+    Private strSN As String     '表SerialNumber
+    Private bVX() As Byte   '通信字节缓冲区
+    Private DataType As Byte    '当前记录数据类型:0-static; 1-realtime;
+    Private SN As Integer      '当前记录的序号 Serial Number
+    Private hold_en As Byte
+    Private CF As Byte
+    Private Language As Byte
+    Private date_format, time_format As Byte
+
+    Private TS As Integer
+    Private pH_buf, pH_dot As Byte
+    Private cell, cond_sol As Byte, tcc As Integer
+    Private tref, tds As Integer
+
+    Private Sub btnClear_Click(sender As Object, e As EventArgs) Handles btnClear.Click
+        DataGridView1.Rows.Clear()
+        ' Resetting SN to 1 lets the next numbered row re-enable Clear and Export.
+        SN = 1
+        btnExport.Enabled() = False
+        btnClear.Enabled = False
+    End Sub
+
+    Private Sub btnDownload_Click(sender As Object, e As EventArgs) Handles btnDownload.Click
+        SerialPort1.Write("&RD#")
+    End Sub
+
+    Private Sub btnSyncDT_Click(sender As Object, e As EventArgs) Handles btnSyncDT.Click
+        Dim bVal(0 To 10) As Byte
+        Dim dtm As DateTime
+
+        dtm = Now()
+        bVal(0) = Asc("&")
+        bVal(1) = Asc("D")
+        bVal(2) = Asc("T")
+        ' Fields go out as raw binary bytes, not ASCII digits. The year is sent as an offset from
+        ' 2000, and DayOfWeek counts Sunday as 0.
+        bVal(3) = dtm.Date.Year - 2000
+        bVal(4) = dtm.Date.Month
+        bVal(5) = dtm.Date.Day
+        bVal(6) = dtm.Date.DayOfWeek
+        bVal(7) = dtm.TimeOfDay.Hours
+        bVal(8) = dtm.TimeOfDay.Minutes
+        bVal(9) = dtm.TimeOfDay.Seconds
+        bVal(10) = Asc("#")
+
+        If SerialPort1.IsOpen = True Then
+            SerialPort1.Write(bVal, 0, 11)
+        End If
+    End Sub
+
+    Private Sub btnExport_Click(sender As Object, e As EventArgs) Handles btnExport.Click
+        Dim oExcel, oBook, oSheet As Object
+        Dim i, rc As Integer
+
+        oExcel = CreateObject("Excel.Application")
+        oBook = oExcel.Workbooks.Add
+        oSheet = oBook.Worksheets(1)
+
+        '创建表头
+        oExcel.Cells(1, 1) = "Serialnumber"
+        oExcel.Cells(1, 2) = "Date"
+        oExcel.Cells(1, 3) = "Time"
+        oExcel.Cells(1, 4) = "Parameter"
+        oExcel.Cells(1, 5) = "MeasureValue"
+        oExcel.Cells(1, 6) = "Unit"
+        oExcel.Cells(1, 7) = "Temperature"
+        oExcel.Cells(1, 8) = "Unit"
+        oExcel.Cells(1, 9) = "MTC/ATC"
+
+        rc = DataGridView1.Rows.Count
+        ' The last grid row is the new-record placeholder, so it is skipped. Data rows start at
+        ' Excel row 2, under the header.
+        For i = 0 To rc - 2
+            oExcel.Cells(i + 2, 1) = DataGridView1.Rows(i).Cells(0).Value
+            oExcel.Cells(i + 2, 2) = DataGridView1.Rows(i).Cells(1).Value
+            oExcel.Cells(i + 2, 3) = DataGridView1.Rows(i).Cells(2).Value
+            oExcel.Cells(i + 2, 4) = DataGridView1.Rows(i).Cells(3).Value
+            oExcel.Cells(i + 2, 5) = DataGridView1.Rows(i).Cells(4).Value
+            oExcel.Cells(i + 2, 6) = DataGridView1.Rows(i).Cells(5).Value
+            oExcel.Cells(i + 2, 7) = DataGridView1.Rows(i).Cells(6).Value
+            oExcel.Cells(i + 2, 8) = DataGridView1.Rows(i).Cells(7).Value
+            oExcel.Cells(i + 2, 9) = DataGridView1.Rows(i).Cells(8).Value
+        Next
+
+        oExcel.Visible = True
+    End Sub
+
+
+    Private Sub Timer1_Tick(sender As Object, e As EventArgs) Handles Timer1.Tick
+        If ComStage = 1 Then    '已发&CY等待回应
+            '会话中 timer1计数器，若超时没有回应则认为没有连接电脑与表正常不能
+            ComCT = ComCT + 1
+            ' Three 1 s ticks without an SN reply mean there is no meter on this port. The port is
+            ' closed and the next listed one tried, with ComStage staying 1.
+            If ComCT > 2 Then
+                Timer1.Enabled = False
+                Timer2.Enabled = False
+                SerialPort1.Close()
+                ComX += 1
+                If ComX < ComboBox1.Items.Count Then    '未到结尾,继续尝试下一个串口
+                    ComboBox1.Text = CStr(ComboBox1.Items(ComX))
+                    SerialPort1.PortName = ComboBox1.Text
+                    Timer1.Enabled = True
+                    Timer2.Enabled = True
+
+                    strTxd = "&CY#"
+                    SerialPort1.Open()
+                    ComCT = 0
+                Else
+                    ToolStripStatusLabel1.Text = "No find the connected meter,please check and press <Refresh>"
+                End If
+            End If
+
+        ElseIf ComStage = 2 Then    '已建立会话
+            ' Once the port has closed, both timers stop and polling ends.
+            If SerialPort1.IsOpen = False Then    '串口已断开
+                Timer1.Enabled = False
+                Timer2.Enabled = False
+            End If
+
+        End If
+
+        ' Every tick re-sends strTxd, so "&CY#" repeats both as the handshake and as a keep-alive
+        ' once the session is up.
+        If SerialPort1.IsOpen = True Then
+            SerialPort1.Write(strTxd)
+            strTxd = "&CY#"
+        End If
+    End Sub
+
+    Private Sub Timer2_Tick(sender As Object, e As EventArgs) Handles Timer2.Tick
+        Dim i, bc As Integer
+
+        ' Everything waiting on this tick is read as one reply frame.
+        bc = SerialPort1.BytesToRead
+        ' Indexes run from 1 to bc, so bVal(1) is the first byte received and bytes 2–3 carry the
+        ' two-letter reply code. Sizing to at least 13 keeps the SN loop in range on a short read,
+        ' with any missing bytes left at 0.
+        Dim bVal(Math.Max(bc, 13)) As Byte
+
+        If bc > 0 Then
+            For i = 1 To bc
+                bVal(i) = SerialPort1.ReadByte
+            Next
+        Else
+            Exit Sub
+        End If
+
+        ' Bytes 4–13 hold the meter serial, whose first two characters later choose the channel
+        ' layout in Recv_Para.
+        If bVal(2) = 83 And bVal(3) = 78 Then  'SN 回应
+            strSN = ""
+            For i = 4 To 13
+                strSN = strSN & Chr(bVal(i))
+            Next
+            Me.Text = "PC-Link(" + strSN + ")"
+
+            ComCT = 0
+            ComStage = 2    '已建立会话
+
+            btnRefresh.Enabled = False
+            ToolStripStatusLabel1.Text = "Connected."
+            btnDownload.Enabled = True
+            btnSyncDT.Enabled = True
+
+        ElseIf bVal(2) = 67 And bVal(3) = 68 Then  'CD 所有实时数据
+            DataType = 1
+            recv_data(bVal)
+
+        ElseIf bVal(2) = 83 And bVal(3) = 68 Then  'SD 有效的静态数据
+            DataType = 0
+            recv_data(bVal)
+
+        ElseIf bVal(2) = 80 And bVal(3) = 65 Then  'PA 所有参数配置
+            Recv_Para(bVal)
+
+        ElseIf bVal(2) = 67 And bVal(3) = 80 Then   'CP 酸碱校正状态
+            Recv_PhCal(bVal)
+
+        ElseIf bVal(2) = 67 And bVal(3) = 67 Then   '电导校正状态
+            Recv_CondCal(bVal)
+
+        End If
+
+    End Sub
+
+    Private Sub Recv_CondCal(ByVal buf() As Byte)
+
+    End Sub
+
+    Private Sub Recv_PhCal(ByVal buf() As Byte)
+
+    End Sub
+
+    Private Sub Recv_Para(ByVal buf() As Byte)
+        Dim bTmp As Integer
+        Dim sType As String
+        Dim i As Byte
+
+        ' Word 4–5 holds hold_en in bits 9 and up, CF in bit 8, date_format in bits 5–7,
+        ' time_format in bit 4 and Language in bits 0–3. For example, 801 gives hold_en 1, CF 1,
+        ' date_format 1, time_format 0 and Language 1.
+        bTmp = buf(4) * 256 + buf(5)
+        If bTmp < 0 Then bTmp += 65536
+        hold_en = bTmp \ (2 ^ 9)
+        bTmp = bTmp Mod (2 ^ 9)
+        CF = bTmp \ (2 ^ 8)
+        bTmp = bTmp Mod (2 ^ 8)
+        date_format = bTmp \ (2 ^ 5)
+        bTmp = bTmp Mod (2 ^ 5)
+        time_format = bTmp \ (2 ^ 4)
+        Language = bTmp Mod (2 ^ 4)
+
+        bTmp = buf(6) * 256 + buf(7)
+        If bTmp < 0 Then bTmp += 65536
+        TS = bTmp
+
+        ' Serials starting "10" or "12" carry pH settings in bytes 8–9, with pH_buf in the upper
+        ' bits and pH_dot in the low 4 bits. Conductivity settings start at byte 7 for "11" and at
+        ' byte 9 for "12".
+        sType = Mid(strSN, 1, 2)
+        If sType = "10" Or sType = "12" Then                ' pH专用通道:ph slope & buf
+            bTmp = buf(8) * 256 + buf(9)
+            If bTmp < 0 Then bTmp += 65536
+            pH_buf = bTmp \ (2 ^ 4)
+            pH_dot = bTmp Mod (2 ^ 4)
+        End If
+
+        If sType = "11" Then                                ' 电导专用通道:cell & cond_sol & tcc
+            i = 7
+        ElseIf sType = "12" Then                            ' Salt通道:cell & cond_sol & tcc, tref & tds reserved
+            i = 9
+        End If
+
+        ' In the first word, cell is the top 4 bits, cond_sol bits 10–11 and tcc the low 10 bits.
+        ' In the next word, tref is the top bits and tds the low 7 bits.
+        If sType = "11" Or sType = "12" Then
+            bTmp = buf(i) * 256 + buf(i + 1)
+            If bTmp < 0 Then bTmp += 65536
+            cell = bTmp \ (2 ^ 12)
+            bTmp = bTmp Mod (2 ^ 12)
+            cond_sol = bTmp \ (2 ^ 10)
+            tcc = bTmp Mod (2 ^ 10)
+
+            bTmp = buf(i + 2) * 256 + buf(i + 3)
+            If bTmp < 0 Then bTmp += 65536
+            tref = bTmp \ (2 ^ 7)
+            tds = bTmp Mod (2 ^ 7)
+        End If
+
+
+    End Sub
+
+    Private Sub recv_data(ByVal buf() As Byte)
+        Dim bTmp As Integer
+        Dim dtSerial, dtDate, dtTime, dtPara, dtUnit1, dtDot As Byte
+        Dim d1, d2, t1, t2, bn, bt As Integer
+        Dim dtSym As String
+        Dim rowI As Integer
+        Dim SerString As String
+        Dim DTString As String
+
+        ' Word 4–5 holds the two-digit year in the top 6 bits once 20 is added, dtTime in bits
+        ' 5–9, and t2 (the hour in the time string) in bits 0–4.
+        bTmp = buf(4) * 256 + buf(5)
+        If bTmp < 0 Then bTmp += 65536
+        dtDate = bTmp \ (2 ^ 10) + 20
+        bTmp = bTmp Mod (2 ^ 10)
+        dtTime = bTmp \ (2 ^ 5)
+        t2 = bTmp Mod (2 ^ 5)
+
+        ' Word 6–7 holds dtSerial in the top 4 bits, t1 (minutes) in bits 6–11 and d2 (seconds) in
+        ' bits 0–5. In the date string dtSerial fills the month slot and dtTime the day slot.
+        bTmp = buf(6) * 256 + buf(7)
+        If bTmp < 0 Then bTmp += 65536
+        dtSerial = bTmp \ (2 ^ 12)
+        bTmp = bTmp Mod (2 ^ 12)
+        t1 = bTmp \ (2 ^ 6)
+        d2 = bTmp Mod (2 ^ 6)
+
+        ' Word 8–9 holds d1 (the parameter code) in the top 3 bits, dtPara (1 = MTC) in bit 12,
+        ' and bn, the raw reading, in the low 12 bits.
+        bTmp = buf(8) * 256 + buf(9)
+        If bTmp < 0 Then bTmp += 65536
+        d1 = bTmp \ (2 ^ 13)
+        bTmp = bTmp Mod (2 ^ 13)
+        dtPara = bTmp \ (2 ^ 12)
+        bn = bTmp Mod (2 ^ 12)
+
+        ' Word 10–11 holds dtDot (the decimal places) in the top 2 bits, dtUnit1 in bits 10–13,
+        ' and bt, the temperature in tenths of ℃, in the low 10 bits.
+        bTmp = buf(10) * 256 + buf(11)
+        If bTmp < 0 Then bTmp += 65536
+        dtDot = bTmp \ (2 ^ 14)
+        bTmp = bTmp Mod (2 ^ 14)
+        dtUnit1 = bTmp \ (2 ^ 10)
+        bt = bTmp Mod (2 ^ 10)
+
+        ' And binds tighter than Or, so this reads d1 = 0 Or (d1 = 7 And dtUnit1 = 2). pH and mV
+        ' arrive offset so that negatives fit: a raw pH of 900 with dtDot 2 becomes 700, shown as
+        ' 7.00, and a raw mV of 1500 with dtDot 0 becomes -500.
+        If d1 = 0 Or d1 = 7 And dtUnit1 = 2 Then  'pH
+            bn -= 200
+        ElseIf d1 = 1 Then  'mV
+            bn -= 2000
+        End If
+
+        rowI = DataGridView1.Rows.Add()
+        DataGridView1.CurrentCell = DataGridView1.Rows(rowI).Cells(0)
+
+
+        If DataType = 0 Then
+            SerString = "*"
+        Else
+            SerString = ""
+        End If
+
+        ' Only these rows take a serial number and date/time; other rows keep those cells empty.
+        ' Static ("SD") records get a "*" prefix.
+        If d1 < 7 Or d1 = 7 And dtUnit1 = 2 Then
+            DataGridView1.Rows(rowI).Cells(0).Value = SerString + Format(SN, "0000")
+            ' SN 1 means the table was empty, so the first numbered row enables Clear and Export.
+            If SN = 1 Then
+                btnClear.Enabled = True
+                btnExport.Enabled() = True
+            End If
+            SN += 1
+
+            ' Format "0000" covers four digits, so numbers past 9999 widen.
+            If SN > 9999 Then
+                MsgBox("Too much data,please firstly clear or export!")
+            End If
+        End If
+
+        If d1 < 7 Or d1 = 7 And dtUnit1 = 2 Then  '只有在pH和Cond和pH&Cond情况下才有Date&Time输出
+            If Language = 0 Then
+                dtSym = "-"
+            Else
+                dtSym = "/"
+            End If
+            If date_format = 0 Then
+                DTString = "20" + Format(dtDate, "00") + dtSym + Format(dtSerial, "00") + dtSym + Format(dtTime, "00")
+            ElseIf date_format = 1 Then
+                DTString = Format(dtSerial, "00") + dtSym + Format(dtTime, "00") + dtSym + "20" + Format(dtDate, "00")
+            Else
+                DTString = Format(dtTime, "00") + dtSym + Format(dtSerial, "00") + dtSym + "20" + Format(dtDate, "00")
+            End If
+            DataGridView1.Rows(rowI).Cells(1).Value = DTString
+
+            If time_format = 0 Then
+                DTString = t2 & ":" & Format(t1, "00") & ":" & Format(d2, "00")
+            Else
+                ' Hours 13–23 drop 12, while 12 stays 12 and takes "pm".
+                If t2 < 13 Then
+                    dtSym = t2
+                Else
+                    dtSym = t2 - 12
+
+                End If
+                DTString = dtSym & ":" & Format(t1, "00") & ":" & Format(d2, "00")
+                If t2 < 12 Then
+                    DTString = DTString & "am"
+                Else
+                    DTString = DTString & "pm"
+                End If
+            End If
+            DataGridView1.Rows(rowI).Cells(2).Value = DTString
+        End If
+
+        '[Parameter]
+        Select Case d1
+            Case 0
+                dtSym = "pH"
+            Case 1
+                dtSym = "mV"
+            Case 2
+                dtSym = "Cond"
+            Case 3
+                dtSym = "TDS"
+            Case 4
+                dtSym = "Salt"
+            Case 7
+                If dtUnit1 = 2 Then
+                    dtSym = "pH"
+                Else
+                    dtSym = "Cond"
+                End If
+        End Select
+        DataGridView1.Rows(rowI).Cells(3).Value = dtSym
+
+        '[MeasureValue]
+        Select Case dtDot
+            Case 0
+                dtSym = bn
+            Case 1
+                dtSym = Format(bn / 10, "#0.0")
+            Case 2
+                dtSym = Format(bn / 100, "#0.00")
+            Case 3
+                dtSym = Format(bn / 1000, "#0.000")
+        End Select
+        DataGridView1.Rows(rowI).Cells(4).Value = dtSym
+
+        '[Unit1]
+        Select Case dtUnit1
+            Case 2
+                dtSym = "pH"
+            Case 3
+                dtSym = "mV"
+            Case 4
+                dtSym = "mS/cm"
+            Case 5
+                dtSym = "uS/cm"
+            Case 6
+                dtSym = "g/L"
+            Case 7
+                dtSym = "mg/L"
+            Case 8
+                dtSym = "ug/L"
+            Case 9
+                dtSym = "ppt"
+            Case 10
+                dtSym = "ppm"
+            Case 11
+                dtSym = "ppb"
+            Case 12
+                dtSym = "Ω·cm"
+            Case 13
+                dtSym = "KΩ·cm"
+            Case 14
+                dtSym = "MΩ·cm"
+            Case 15
+                dtSym = "%"
+        End Select
+        DataGridView1.Rows(rowI).Cells(5).Value = dtSym
+
+        '[Temperature]
+        If CF = 1 Then
+            DataGridView1.Rows(rowI).Cells(6).Value = Format(bt / 10, "#0.0")
+            DataGridView1.Rows(rowI).Cells(7).Value = "℃"
+        Else
+            ' bt is in tenths of ℃ and 320 is 32 °F in tenths, so bt 250 gives (450 + 320) / 10 =
+            ' 77.0℉.
+            DataGridView1.Rows(rowI).Cells(6).Value = Format((1.8 * bt + 320) / 10, "#0.0")
+            DataGridView1.Rows(rowI).Cells(7).Value = "℉"
+        End If
+
+        '[MTC/ATC]
+        If dtPara = 1 Then  '手动
+            If Language = 0 Then
+                DataGridView1.Rows(rowI).Cells(8).Value = "MTC"
+            Else
+                DataGridView1.Rows(rowI).Cells(8).Value = "Manual"
+            End If
+        Else
+            If Language = 0 Then
+                DataGridView1.Rows(rowI).Cells(8).Value = "ATC"
+            Else
+                DataGridView1.Rows(rowI).Cells(8).Value = "Auto"
+            End If
+        End If
+    End Sub
+
+    Private Sub btnRefresh_Click(sender As Object, e As EventArgs) Handles btnRefresh.Click
+        Dim coms() As String = IO.Ports.SerialPort.GetPortNames()
+        Dim s As String
+        ComboBox1.Items.Clear()
+        ToolStripStatusLabel1.Text = "Searching for the meter,please wait..."
+        For Each s In coms
+            ComboBox1.Items.Add(s)
+        Next
+
+        If ComboBox1.Items.Count > 0 Then
+            ComX = 0
+            ComboBox1.Text = CStr(ComboBox1.Items(ComX))
+            SerialPort1.PortName = ComboBox1.Text
+            Timer1.Enabled = True
+            Timer2.Enabled = True
+
+            strTxd = "&CY#"
+            SerialPort1.Open()
+            If SerialPort1.IsOpen = True Then
+                SerialPort1.Write(strTxd)
+            End If
+
+            ' Stage 1 lets Timer1 count unanswered handshakes; only an SN reply moves it to 2.
+            ComStage = 1
+            ComCT = 0
+        End If
+    End Sub
+
+    Private Sub btnQuit_Click(sender As Object, e As EventArgs) Handles btnQuit.Click
+        Me.Close()
+    End Sub
+
+    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+        Dim coms() As String = IO.Ports.SerialPort.GetPortNames()
+        Dim s As String
+
+
+        Language = 0
+        date_format = 0
+        time_format = 0
+        ' CF 1 (℃) and format 0 stand until a "PA" reply overwrites them.
+        CF = 1
+        SN = 1
+
+        ComboBox1.Items.Clear()
+        ToolStripStatusLabel1.Text = "Searching for the meter,please wait..."
+        For Each s In coms
+            ComboBox1.Items.Add(s)
+        Next
+
+        If ComboBox1.Items.Count > 0 Then
+            ComX = 0
+            ComboBox1.Text = CStr(ComboBox1.Items(ComX))
+            SerialPort1.PortName = ComboBox1.Text
+            Timer1.Enabled = True
+            Timer2.Enabled = True
+
+            strTxd = "&CY#"
+            SerialPort1.Open()
+            If SerialPort1.IsOpen = True Then
+                SerialPort1.Write(strTxd)
+            End If
+
+            ComStage = 1
+            ComCT = 0
+        End If
+    End Sub
+End Class
