@@ -88,7 +88,7 @@ Public Class Form1Tests
         Assert.Equal("Searching for the meter,please wait...", form.ToolStripStatusLabel1.Text)
         Until(Function() form.ToolStripStatusLabel1.Text.StartsWith("No find"), SearchSeconds)
         Assert.Equal("No find the connected meter,please check and press <Refresh>", form.ToolStripStatusLabel1.Text)
-        Assert.Contains("&CY#&CY#&CY#", Sent())
+        Assert.Equal("&CY#&CY#&CY#", Sent())
         Assert.False(form.SerialPort1.IsOpen)
 
         form.btnRefresh.PerformClick()
@@ -135,7 +135,8 @@ Public Class Form1Tests
     Public Sub PhAndMvArriveOffsetAndOnlyPhCountsForTheCombinedChannel()
         Connect()
         Assert.Equal({"-500", "mV"}, Record("SD", 26, 12, 1, 9, 0, 0, 1, 0, 1500, 0, 3, 250).Skip(4).Take(2))
-        Assert.Equal({"*0002", "5.03", "pH"}, Record("SD", 26, 12, 1, 9, 0, 0, 7, 0, 703, 2, 2, 250).Where(Function(c, i) i = 0 OrElse i = 4 OrElse i = 5))
+        Dim combinedPh = Record("SD", 26, 12, 1, 9, 0, 0, 7, 0, 703, 2, 2, 250)
+        Assert.Equal({"*0002", "5.03", "pH"}, {combinedPh(0), combinedPh(4), combinedPh(5)})
         ' The combined channel's conductivity takes no number, date or time, and no offset.
         Assert.Equal({Nothing, Nothing, Nothing, "Cond", "1413", "uS/cm"}, Record("SD", 26, 12, 1, 9, 0, 0, 7, 0, 1413, 0, 5, 250).Take(6))
         Assert.Equal("*0003", Record("SD", 26, 12, 1, 9, 0, 0, 2, 0, 1413, 0, 5, 250)(0))
