@@ -11,7 +11,7 @@ Public Class Form1
     Private ComStage As Byte    '串口通信状态 0-无会话(未通信),1-会话中(已发&CY握手但未回应),2-已建立会话(通信正常);
 
     Private strSN As String     '表SerialNumber
-    Private bVX() As Byte   '通信字节缓冲区
+    Private bVX() As Byte = {}   '通信字节缓冲区
     Private DataType As Byte    '当前记录数据类型:0-static; 1-realtime;
     Private SN As Integer      '当前记录的序号 Serial Number
     Private hold_en As Byte
@@ -33,7 +33,9 @@ Public Class Form1
     End Sub
 
     Private Sub btnDownload_Click(sender As Object, e As EventArgs) Handles btnDownload.Click
-        SerialPort1.Write("&RD#")
+        If SerialPort1.IsOpen = True Then
+            SerialPort1.Write("&RD#")
+        End If
     End Sub
 
     Private Sub btnSyncDT_Click(sender As Object, e As EventArgs) Handles btnSyncDT.Click
@@ -116,7 +118,11 @@ Public Class Form1
                     Timer2.Enabled = True
 
                     strTxd = "&CY#"
-                    SerialPort1.Open()
+                    Try
+                        SerialPort1.Open()
+                    Catch ex As Exception When TypeOf ex Is UnauthorizedAccessException OrElse TypeOf ex Is IO.IOException
+                        Timer2.Enabled = False    ' Timer1 still moves on to the next port after 3 s
+                    End Try
                     ComCT = 0
                 Else
                     ToolStripStatusLabel1.Text = "No find the connected meter,please check and press <Refresh>"
@@ -124,10 +130,14 @@ Public Class Form1
             End If
 
         ElseIf ComStage = 2 Then    '已建立会话
-            ' Once the port has closed, both timers stop and polling ends.
+            ' Once the port has closed, both timers stop, polling ends and Refresh takes the place of
+            ' Download and Sync.
             If SerialPort1.IsOpen = False Then    '串口已断开
                 Timer1.Enabled = False
                 Timer2.Enabled = False
+                btnRefresh.Enabled = True
+                btnDownload.Enabled = False
+                btnSyncDT.Enabled = False
             End If
 
         End If
@@ -143,17 +153,37 @@ Public Class Form1
     Private Sub Timer2_Tick(sender As Object, e As EventArgs) Handles Timer2.Tick
         Dim i, bc As Integer
 
-        ' Everything waiting on this tick is read as one reply frame.
+        ' Bytes gather in bVX across ticks, and any before a frame's "&" are dropped. Each tick takes
+        ' the first whole frame, which ends at the first "#" after the last byte that its reader
+        ' takes: byte 13 for SN, 11 for CD and SD, and for PA 9, 11 or 13 by the meter type, as in
+        ' Recv_Para.
         bc = SerialPort1.BytesToRead
-        ' Indexes run from 1 to bc, so bVal(1) is the first byte received and bytes 2–3 carry the
-        ' two-letter reply code. Sizing to at least 13 keeps the SN loop in range on a short read,
-        ' with any missing bytes left at 0.
+        ReDim Preserve bVX(bVX.Length + bc - 1)
+        For i = bVX.Length - bc To bVX.Length - 1
+            bVX(i) = SerialPort1.ReadByte
+        Next
+        i = Array.IndexOf(bVX, CByte(Asc("&")))
+        bVX = bVX.Skip(If(i < 0, bVX.Length, i)).ToArray()
+        Select Case Mid(System.Text.Encoding.ASCII.GetString(bVX), 2, 2)
+            Case "SN"
+                i = 13
+            Case "CD", "SD"
+                i = 11
+            Case "PA"
+                i = If(Mid(strSN, 1, 2) = "11", 11, If(Mid(strSN, 1, 2) = "12", 13, 9))
+            Case Else
+                i = 3
+        End Select
+        bc = Array.IndexOf(bVX, CByte(Asc("#")), Math.Min(i, bVX.Length)) + 1
+        ' Indexes run from 1 to bc, so bVal(1) is the frame's first byte and bytes 2–3 carry the
+        ' two-letter reply code.
         Dim bVal(Math.Max(bc, 13)) As Byte
 
         If bc > 0 Then
             For i = 1 To bc
-                bVal(i) = SerialPort1.ReadByte
+                bVal(i) = bVX(i - 1)
             Next
+            bVX = bVX.Skip(bc).ToArray()
         Else
             Exit Sub
         End If
@@ -228,8 +258,8 @@ Public Class Form1
         TS = bTmp
 
         ' Serials starting "10" or "12" carry pH settings in bytes 8–9, with pH_buf in the upper
-        ' bits and pH_dot in the low 4 bits. Conductivity settings start at byte 7 for "11" and at
-        ' byte 9 for "12".
+        ' bits and pH_dot in the low 4 bits. Conductivity settings start at byte 8 for "11" and at
+        ' byte 10 for "12".
         sType = Mid(strSN, 1, 2)
         If sType = "10" Or sType = "12" Then                ' pH专用通道:ph slope & buf
             bTmp = buf(8) * 256 + buf(9)
@@ -239,9 +269,9 @@ Public Class Form1
         End If
 
         If sType = "11" Then                                ' 电导专用通道:cell & cond_sol & tcc
-            i = 7
+            i = 8
         ElseIf sType = "12" Then                            ' Salt通道:cell & cond_sol & tcc, tref & tds reserved
-            i = 9
+            i = 10
         End If
 
         ' In the first word, cell is the top 4 bits, cond_sol bits 10–11 and tcc the low 10 bits.
@@ -362,8 +392,10 @@ Public Class Form1
             If time_format = 0 Then
                 DTString = t2 & ":" & Format(t1, "00") & ":" & Format(d2, "00")
             Else
-                ' Hours 13–23 drop 12, while 12 stays 12 and takes "pm".
-                If t2 < 13 Then
+                ' Hour 0 shows as 12 and hours 13–23 drop 12, while 12 stays 12 and takes "pm".
+                If t2 = 0 Then
+                    dtSym = 12
+                ElseIf t2 < 13 Then
                     dtSym = t2
                 Else
                     dtSym = t2 - 12
@@ -485,12 +517,17 @@ Public Class Form1
         If ComboBox1.Items.Count > 0 Then
             ComX = 0
             ComboBox1.Text = CStr(ComboBox1.Items(ComX))
+            SerialPort1.Close()    ' a search may still hold a port open
             SerialPort1.PortName = ComboBox1.Text
             Timer1.Enabled = True
             Timer2.Enabled = True
 
             strTxd = "&CY#"
-            SerialPort1.Open()
+            Try
+                SerialPort1.Open()
+            Catch ex As Exception When TypeOf ex Is UnauthorizedAccessException OrElse TypeOf ex Is IO.IOException
+                Timer2.Enabled = False    ' Timer1 still moves on to the next port after 3 s
+            End Try
             If SerialPort1.IsOpen = True Then
                 SerialPort1.Write(strTxd)
             End If
@@ -531,7 +568,11 @@ Public Class Form1
             Timer2.Enabled = True
 
             strTxd = "&CY#"
-            SerialPort1.Open()
+            Try
+                SerialPort1.Open()
+            Catch ex As Exception When TypeOf ex Is UnauthorizedAccessException OrElse TypeOf ex Is IO.IOException
+                Timer2.Enabled = False    ' Timer1 still moves on to the next port after 3 s
+            End Try
             If SerialPort1.IsOpen = True Then
                 SerialPort1.Write(strTxd)
             End If

@@ -21,8 +21,9 @@ Public Class Form1Tests
         meter.Close()
         socat.Kill()
         socat.WaitForExit()
-        File.Delete("/dev/ttyUSB0")
-        File.Delete("/dev/pclink-meter")
+        For Each name In {"/dev/ttyUSB0", "/dev/pclink-meter", "/dev/ttyUSB8", "/dev/ttyUSB9"}
+            File.Delete(name)
+        Next
     End Sub
 
     ' Form1 gives each listed port 3 s.
@@ -45,9 +46,12 @@ Public Class Form1Tests
         Return Text.Encoding.GetEncoding(28591).GetString(received.ToArray())
     End Function
 
+    Private Function Frame(code As String, body As Byte()) As Byte()
+        Return Text.Encoding.ASCII.GetBytes("&" & code).Concat(body).Concat({CByte(Asc("#"))}).ToArray()
+    End Function
+
     Private Sub Send(code As String, body As Byte())
-        Dim frame = Text.Encoding.ASCII.GetBytes("&" & code).Concat(body).Concat({CByte(Asc("#"))}).ToArray()
-        meter.Write(frame, 0, frame.Length)
+        meter.Write(Frame(code, body), 0, body.Length + 4)
     End Sub
 
     ' Once Form1 has sent its next "&CY#", it has read all that was sent before.
@@ -91,8 +95,14 @@ Public Class Form1Tests
         Assert.Equal("&CY#&CY#&CY#", Sent())
         Assert.False(form.SerialPort1.IsOpen)
 
+        ' Listed ports that can't be opened are passed over, and Refresh pressed mid-search, with a
+        ' port open, starts the search over.
+        File.WriteAllText("/dev/ttyUSB8", "")
+        File.WriteAllText("/dev/ttyUSB9", "")
         form.btnRefresh.PerformClick()
         Assert.Equal("Searching for the meter,please wait...", form.ToolStripStatusLabel1.Text)
+        Until(Function() form.SerialPort1.IsOpen, SearchSeconds)
+        form.btnRefresh.PerformClick()
         Connect()
     End Sub
 
@@ -147,6 +157,22 @@ Public Class Form1Tests
         Connect()
         form.btnDownload.PerformClick()
         Until(Function() Sent().Contains("&RD#"))
+
+        ' Records sent back to back arrive in one read, and a record may arrive split across reads.
+        ' Each is pH 7.00 at 25.0 ℃, taken on 2026-12-01 at 9:00:ss.
+        Dim stored = Function(ss As Byte) Frame("SD", {&H18, &H29, &HC0, ss, &H3, &H84, &H88, &HFA})
+        Dim bytes = stored(1).Concat(stored(2)).Concat(stored(3)).ToArray()
+        meter.Write(bytes, 0, 30)
+        Dim later = Now.AddMilliseconds(100)
+        Until(Function() Now > later)
+        meter.Write(bytes, 30, 6)
+        Until(Function() form.DataGridView1.Rows.Count = 4)
+        Assert.Equal({"*0001", "9:00:01", "*0002", "9:00:02", "*0003", "9:00:03"},
+                     {0, 1, 2}.SelectMany(Function(i) {Row(i)(0), Row(i)(2)}))
+
+        ' Once the port has closed, Download sends nothing and doesn't fail.
+        form.SerialPort1.Close()
+        form.btnDownload.PerformClick()
     End Sub
 
     <Fact>

@@ -75,13 +75,12 @@ Module Meter
         Return words.SelectMany(Function(w) {CByte(w >> 8), CByte(w And 255)}).ToArray()
     End Function
 
-    ' Each frame is written at once and followed by a pause, so that PCLink reads it alone.
+    ' Each frame is written whole; the live timer's frames never land inside another.
     Private Sub Send(code As String, body As Byte())
         SyncLock output
             Dim frame = Text.Encoding.ASCII.GetBytes("&" & code).Concat(body).Concat({CByte(Asc("#"))}).ToArray()
             output.Write(frame, 0, frame.Length)
             output.Flush()
-            Threading.Thread.Sleep(100)
         End SyncLock
     End Sub
 End Module
