@@ -164,7 +164,7 @@ Public Class Form1
         Next
         i = Array.IndexOf(bVX, CByte(Asc("&")))
         bVX = bVX.Skip(If(i < 0, bVX.Length, i)).ToArray()
-        Select Case Mid(System.Text.Encoding.ASCII.GetString(bVX), 2, 2)
+        Select Case Mid(System.Text.Encoding.ASCII.GetString(bVX.Take(3).ToArray()), 2, 2)
             Case "SN"
                 i = 13
             Case "CD", "SD"
