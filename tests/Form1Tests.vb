@@ -51,7 +51,8 @@ Public Class Form1Tests
     End Function
 
     Private Sub Send(code As String, body As Byte())
-        meter.Write(Frame(code, body), 0, body.Length + 4)
+        Dim bytes = Frame(code, body)
+        meter.Write(bytes, 0, bytes.Length)
     End Sub
 
     ' Once Form1 has sent its next "&CY#", it has read all that was sent before.
