@@ -295,56 +295,56 @@ Public Class Form1
 
     Private Sub recv_data(ByVal buf() As Byte)
         Dim bTmp As Integer
-        Dim dtSerial, dtDate, dtTime, dtPara, dtUnit1, dtDot As Byte
-        Dim d1, d2, t1, t2, bn, bt As Integer
+        Dim dtMonth, dtYear, dtDay, dtMTC, dtUnit1, dtDot As Byte
+        Dim dtParam, dtSecond, dtMinute, dtHour, dtValue, dtTemp As Integer
         Dim dtSym As String
         Dim rowI As Integer
         Dim SerString As String
         Dim DTString As String
 
-        ' Word 4–5 holds the two-digit year in the top 6 bits once 20 is added, dtTime in bits
-        ' 5–9, and t2 (the hour in the time string) in bits 0–4.
+        ' Word 4–5 holds the two-digit year in the top 6 bits once 20 is added, the day in bits
+        ' 5–9, and the hour in bits 0–4.
         bTmp = buf(4) * 256 + buf(5)
         If bTmp < 0 Then bTmp += 65536
-        dtDate = bTmp \ (2 ^ 10) + 20
+        dtYear = bTmp \ (2 ^ 10) + 20
         bTmp = bTmp Mod (2 ^ 10)
-        dtTime = bTmp \ (2 ^ 5)
-        t2 = bTmp Mod (2 ^ 5)
+        dtDay = bTmp \ (2 ^ 5)
+        dtHour = bTmp Mod (2 ^ 5)
 
-        ' Word 6–7 holds dtSerial in the top 4 bits, t1 (minutes) in bits 6–11 and d2 (seconds) in
-        ' bits 0–5. In the date string dtSerial fills the month slot and dtTime the day slot.
+        ' Word 6–7 holds the month in the top 4 bits, the minutes in bits 6–11 and the seconds in
+        ' bits 0–5.
         bTmp = buf(6) * 256 + buf(7)
         If bTmp < 0 Then bTmp += 65536
-        dtSerial = bTmp \ (2 ^ 12)
+        dtMonth = bTmp \ (2 ^ 12)
         bTmp = bTmp Mod (2 ^ 12)
-        t1 = bTmp \ (2 ^ 6)
-        d2 = bTmp Mod (2 ^ 6)
+        dtMinute = bTmp \ (2 ^ 6)
+        dtSecond = bTmp Mod (2 ^ 6)
 
-        ' Word 8–9 holds d1 (the parameter code) in the top 3 bits, dtPara (1 = MTC) in bit 12,
-        ' and bn, the raw reading, in the low 12 bits.
+        ' Word 8–9 holds the parameter code in the top 3 bits, dtMTC (1 = MTC) in bit 12, and
+        ' dtValue, the raw reading, in the low 12 bits.
         bTmp = buf(8) * 256 + buf(9)
         If bTmp < 0 Then bTmp += 65536
-        d1 = bTmp \ (2 ^ 13)
+        dtParam = bTmp \ (2 ^ 13)
         bTmp = bTmp Mod (2 ^ 13)
-        dtPara = bTmp \ (2 ^ 12)
-        bn = bTmp Mod (2 ^ 12)
+        dtMTC = bTmp \ (2 ^ 12)
+        dtValue = bTmp Mod (2 ^ 12)
 
         ' Word 10–11 holds dtDot (the decimal places) in the top 2 bits, dtUnit1 in bits 10–13,
-        ' and bt, the temperature in tenths of ℃, in the low 10 bits.
+        ' and dtTemp, the temperature in tenths of ℃, in the low 10 bits.
         bTmp = buf(10) * 256 + buf(11)
         If bTmp < 0 Then bTmp += 65536
         dtDot = bTmp \ (2 ^ 14)
         bTmp = bTmp Mod (2 ^ 14)
         dtUnit1 = bTmp \ (2 ^ 10)
-        bt = bTmp Mod (2 ^ 10)
+        dtTemp = bTmp Mod (2 ^ 10)
 
-        ' And binds tighter than Or, so this reads d1 = 0 Or (d1 = 7 And dtUnit1 = 2). pH and mV
-        ' arrive offset so that negatives fit: a raw pH of 900 with dtDot 2 becomes 700, shown as
-        ' 7.00, and a raw mV of 1500 with dtDot 0 becomes -500.
-        If d1 = 0 Or d1 = 7 And dtUnit1 = 2 Then  'pH
-            bn -= 200
-        ElseIf d1 = 1 Then  'mV
-            bn -= 2000
+        ' And binds tighter than Or, so this reads dtParam = 0 Or (dtParam = 7 And dtUnit1 = 2). pH
+        ' and mV arrive offset so that negatives fit: a raw pH of 900 with dtDot 2 becomes 700,
+        ' shown as 7.00, and a raw mV of 1500 with dtDot 0 becomes -500.
+        If dtParam = 0 Or dtParam = 7 And dtUnit1 = 2 Then  'pH
+            dtValue -= 200
+        ElseIf dtParam = 1 Then  'mV
+            dtValue -= 2000
         End If
 
         rowI = DataGridView1.Rows.Add()
@@ -359,7 +359,7 @@ Public Class Form1
 
         ' Only these rows take a serial number and date/time; other rows keep those cells empty.
         ' Static ("SD") records get a "*" prefix.
-        If d1 < 7 Or d1 = 7 And dtUnit1 = 2 Then
+        If dtParam < 7 Or dtParam = 7 And dtUnit1 = 2 Then
             DataGridView1.Rows(rowI).Cells(0).Value = SerString + Format(SN, "0000")
             ' SN 1 means the table was empty, so the first numbered row enables Clear and Export.
             If SN = 1 Then
@@ -374,35 +374,35 @@ Public Class Form1
             End If
         End If
 
-        If d1 < 7 Or d1 = 7 And dtUnit1 = 2 Then  '只有在pH和Cond和pH&Cond情况下才有Date&Time输出
+        If dtParam < 7 Or dtParam = 7 And dtUnit1 = 2 Then  '只有在pH和Cond和pH&Cond情况下才有Date&Time输出
             If Language = 0 Then
                 dtSym = "-"
             Else
                 dtSym = "/"
             End If
             If date_format = 0 Then
-                DTString = "20" + Format(dtDate, "00") + dtSym + Format(dtSerial, "00") + dtSym + Format(dtTime, "00")
+                DTString = "20" + Format(dtYear, "00") + dtSym + Format(dtMonth, "00") + dtSym + Format(dtDay, "00")
             ElseIf date_format = 1 Then
-                DTString = Format(dtSerial, "00") + dtSym + Format(dtTime, "00") + dtSym + "20" + Format(dtDate, "00")
+                DTString = Format(dtMonth, "00") + dtSym + Format(dtDay, "00") + dtSym + "20" + Format(dtYear, "00")
             Else
-                DTString = Format(dtTime, "00") + dtSym + Format(dtSerial, "00") + dtSym + "20" + Format(dtDate, "00")
+                DTString = Format(dtDay, "00") + dtSym + Format(dtMonth, "00") + dtSym + "20" + Format(dtYear, "00")
             End If
             DataGridView1.Rows(rowI).Cells(1).Value = DTString
 
             If time_format = 0 Then
-                DTString = t2 & ":" & Format(t1, "00") & ":" & Format(d2, "00")
+                DTString = dtHour & ":" & Format(dtMinute, "00") & ":" & Format(dtSecond, "00")
             Else
                 ' Hour 0 shows as 12 and hours 13–23 drop 12, while 12 stays 12 and takes "pm".
-                If t2 = 0 Then
+                If dtHour = 0 Then
                     dtSym = 12
-                ElseIf t2 < 13 Then
-                    dtSym = t2
+                ElseIf dtHour < 13 Then
+                    dtSym = dtHour
                 Else
-                    dtSym = t2 - 12
+                    dtSym = dtHour - 12
 
                 End If
-                DTString = dtSym & ":" & Format(t1, "00") & ":" & Format(d2, "00")
-                If t2 < 12 Then
+                DTString = dtSym & ":" & Format(dtMinute, "00") & ":" & Format(dtSecond, "00")
+                If dtHour < 12 Then
                     DTString = DTString & "am"
                 Else
                     DTString = DTString & "pm"
@@ -412,7 +412,7 @@ Public Class Form1
         End If
 
         '[Parameter]
-        Select Case d1
+        Select Case dtParam
             Case 0
                 dtSym = "pH"
             Case 1
@@ -435,13 +435,13 @@ Public Class Form1
         '[MeasureValue]
         Select Case dtDot
             Case 0
-                dtSym = bn
+                dtSym = dtValue
             Case 1
-                dtSym = Format(bn / 10, "#0.0")
+                dtSym = Format(dtValue / 10, "#0.0")
             Case 2
-                dtSym = Format(bn / 100, "#0.00")
+                dtSym = Format(dtValue / 100, "#0.00")
             Case 3
-                dtSym = Format(bn / 1000, "#0.000")
+                dtSym = Format(dtValue / 1000, "#0.000")
         End Select
         DataGridView1.Rows(rowI).Cells(4).Value = dtSym
 
@@ -480,17 +480,17 @@ Public Class Form1
 
         '[Temperature]
         If CF = 1 Then
-            DataGridView1.Rows(rowI).Cells(6).Value = Format(bt / 10, "#0.0")
+            DataGridView1.Rows(rowI).Cells(6).Value = Format(dtTemp / 10, "#0.0")
             DataGridView1.Rows(rowI).Cells(7).Value = "℃"
         Else
-            ' bt is in tenths of ℃ and 320 is 32 °F in tenths, so bt 250 gives (450 + 320) / 10 =
-            ' 77.0℉.
-            DataGridView1.Rows(rowI).Cells(6).Value = Format((1.8 * bt + 320) / 10, "#0.0")
+            ' dtTemp is in tenths of ℃ and 320 is 32 °F in tenths, so dtTemp 250 gives
+            ' (450 + 320) / 10 = 77.0℉.
+            DataGridView1.Rows(rowI).Cells(6).Value = Format((1.8 * dtTemp + 320) / 10, "#0.0")
             DataGridView1.Rows(rowI).Cells(7).Value = "℉"
         End If
 
         '[MTC/ATC]
-        If dtPara = 1 Then  '手动
+        If dtMTC = 1 Then  '手动
             If Language = 0 Then
                 DataGridView1.Rows(rowI).Cells(8).Value = "MTC"
             Else
