@@ -28,7 +28,7 @@ Public Class Form1
         DataGridView1.Rows.Clear()
         ' Resetting SN to 1 lets the next numbered row re-enable Clear and Export.
         SN = 1
-        btnExport.Enabled() = False
+        btnExport.Enabled = False
         btnClear.Enabled = False
     End Sub
 
@@ -364,7 +364,7 @@ Public Class Form1
             ' SN 1 means the table was empty, so the first numbered row enables Clear and Export.
             If SN = 1 Then
                 btnClear.Enabled = True
-                btnExport.Enabled() = True
+                btnExport.Enabled = True
             End If
             SN += 1
 
