@@ -11,7 +11,7 @@ Public Class Form1
     Private ComStage As Byte    '串口通信状态 0-无会话(未通信),1-会话中(已发&CY握手但未回应),2-已建立会话(通信正常);
 
     Private strSN As String     '表SerialNumber
-    Private bVX() As Byte = {}   '通信字节缓冲区
+    Private bRxBuf() As Byte = {}   '通信字节缓冲区
     Private DataType As Byte    '当前记录数据类型:0-static; 1-realtime;
     Private SN As Integer      '当前记录的序号 Serial Number
     Private hold_en As Byte
@@ -153,18 +153,18 @@ Public Class Form1
     Private Sub Timer2_Tick(sender As Object, e As EventArgs) Handles Timer2.Tick
         Dim i, bc As Integer
 
-        ' Bytes gather in bVX across ticks, and any before a frame's "&" are dropped. Each tick takes
-        ' the first whole frame, which ends at the first "#" after the last byte that its reader
-        ' takes: byte 13 for SN, 11 for CD and SD, and for PA 9, 11 or 13 by the meter type, as in
-        ' Recv_Para.
+        ' Bytes gather in bRxBuf across ticks, and any before a frame's "&" are dropped. Each tick
+        ' takes the first whole frame, which ends at the first "#" after the last byte that its
+        ' reader takes: byte 13 for SN, 11 for CD and SD, and for PA 9, 11 or 13 by the meter type,
+        ' as in Recv_Para.
         bc = SerialPort1.BytesToRead
-        ReDim Preserve bVX(bVX.Length + bc - 1)
-        For i = bVX.Length - bc To bVX.Length - 1
-            bVX(i) = SerialPort1.ReadByte
+        ReDim Preserve bRxBuf(bRxBuf.Length + bc - 1)
+        For i = bRxBuf.Length - bc To bRxBuf.Length - 1
+            bRxBuf(i) = SerialPort1.ReadByte
         Next
-        i = Array.IndexOf(bVX, CByte(Asc("&")))
-        bVX = bVX.Skip(If(i < 0, bVX.Length, i)).ToArray()
-        Select Case Mid(System.Text.Encoding.ASCII.GetString(bVX.Take(3).ToArray()), 2, 2)
+        i = Array.IndexOf(bRxBuf, CByte(Asc("&")))
+        bRxBuf = bRxBuf.Skip(If(i < 0, bRxBuf.Length, i)).ToArray()
+        Select Case Mid(System.Text.Encoding.ASCII.GetString(bRxBuf.Take(3).ToArray()), 2, 2)
             Case "SN"
                 i = 13
             Case "CD", "SD"
@@ -174,16 +174,16 @@ Public Class Form1
             Case Else
                 i = 3
         End Select
-        bc = Array.IndexOf(bVX, CByte(Asc("#")), Math.Min(i, bVX.Length)) + 1
+        bc = Array.IndexOf(bRxBuf, CByte(Asc("#")), Math.Min(i, bRxBuf.Length)) + 1
         ' Indexes run from 1 to bc, so bVal(1) is the frame's first byte and bytes 2–3 carry the
         ' two-letter reply code.
         Dim bVal(Math.Max(bc, 13)) As Byte
 
         If bc > 0 Then
             For i = 1 To bc
-                bVal(i) = bVX(i - 1)
+                bVal(i) = bRxBuf(i - 1)
             Next
-            bVX = bVX.Skip(bc).ToArray()
+            bRxBuf = bRxBuf.Skip(bc).ToArray()
         Else
             Exit Sub
         End If
